@@ -224,6 +224,20 @@ Partial Public Class frmMain
 		End If
 	End Sub
 
+	''' <summary>
+	''' Fills the vocabulary from omcsnet.txt beside the program: a line a word, in lower case, then
+	''' a tab and its context words joined by commas.
+	''' </summary>
+	Private Sub InitializeOMCSNet()
+		Using parser As New TextFieldParser(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "omcsnet.txt"))
+			parser.SetDelimiters(vbTab)
+			Do Until parser.EndOfData
+				Dim fields() As String = parser.ReadFields()
+				vocabulary.Item(fields(0)) = fields(1)
+			Loop
+		End Using
+	End Sub
+
 #End Region
 
 #Region "Begin/End Recognition"
