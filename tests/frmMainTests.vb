@@ -44,7 +44,7 @@ Public Class frmMainTests
     End Sub
 
     <Fact>
-    Public Sub FileExitStopsDictationAndEndsTheProgram()
+    Public Sub FileExitEndsTheProgram()
         RunProgram(Sub(form, microphone)
                        form.mnuExit.PerformClick()
                        Assert.True(form.IsDisposed)
