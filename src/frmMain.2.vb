@@ -32,6 +32,7 @@ Partial Public Class frmMain
         contexts = GetContextForWord(LCase(userText))
 
         Dim i As Integer
+        currentContextList.Clear()
 
         If (contexts.Count > 0) Then
             ' Collection indexes from 1, unlike the ArrayList indexed from 0 below.
@@ -41,6 +42,7 @@ Partial Public Class frmMain
         End If
 
         If (verboseMode) Then
+            lstOMContext.Items.Clear()
             For i = 0 To currentContextList.Count - 1
                 lstOMContext.Items.Add(currentContextList.Item(i))
             Next

@@ -58,6 +58,8 @@ Public Class frmMainTests
                        Assert.Empty(form.lstOMContext.Items)
                        form.txtInput.Text = "dog"
                        Assert.Equal({"animal", "pet", "bark", "bone", "tail"}, form.lstOMContext.Items.Cast(Of String)())
+                       form.txtInput.Text = "cat"
+                       Assert.Equal({"animal", "pet", "meow", "mouse", "fur"}, form.lstOMContext.Items.Cast(Of String)())
                    End Sub)
     End Sub
 
