@@ -274,6 +274,7 @@ Partial Public Class frmMain
 
 		Dim count As Integer
 		Dim currStr As String
+		currentVoiceAlternates.Clear()
 		If verboseMode Then lstVRAlternates.Items.Clear()
 		For count = 0 To CInt(speechAlternates.Count) - 1
 			currStr = speechAlternates.Item(count).PhraseInfo.GetText(0, -1, True)
