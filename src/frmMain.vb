@@ -206,7 +206,7 @@ Partial Public Class frmMain
 #Region "Program Start"
 	Private Sub frmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 		'start the voice recognition engine
-		SpeechInitializeEngine()
+		speechInitializeEngine()
 		InitializeOMCSNet()
 		'show
 		Me.isListening(True)
