@@ -276,7 +276,7 @@ Partial Public Class frmMain
 		Dim currStr As String
 		currentVoiceAlternates.Clear()
 		If verboseMode Then lstVRAlternates.Items.Clear()
-		For count = 0 To CInt(speechAlternates.Count) - 1
+		For count = 0 To speechAlternates.Count - 1
 			currStr = speechAlternates.Item(count).PhraseInfo.GetText(0, -1, True)
 			currentVoiceAlternates.Add(currStr)
 			' The list box only shows alternates in verbose mode, but every alternate is still
