@@ -193,7 +193,7 @@ Partial Public Class frmMain
 	''' Keeps the listening flag and the button caption in step; change currentlyListening only
 	''' through here.
 	''' </summary>
-	Private Sub isListening(ByVal areWeListening As Boolean)
+	Private Sub SetListening(ByVal areWeListening As Boolean)
 		currentlyListening = areWeListening
 		If currentlyListening Then
 			btnBeginEndRecognition.Text = "End Listening"
@@ -209,7 +209,7 @@ Partial Public Class frmMain
 		speechInitializeEngine()
 		InitializeOMCSNet()
 		'show
-		Me.isListening(True)
+		Me.SetListening(True)
 		speechGrammar.DictationSetState(SpeechRuleState.SGDSActive) 'start recognizing input
 		verboseMode = True
 	End Sub
@@ -244,7 +244,7 @@ Partial Public Class frmMain
 
 	Private Sub btnBeginEndRecognition_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnBeginEndRecognition.Click
 		' The flag is flipped first, so the branch below acts on the new state.
-		Me.isListening(Not currentlyListening)
+		Me.SetListening(Not currentlyListening)
 		If currentlyListening Then
 			speechGrammar.DictationSetState(SpeechRuleState.SGDSActive) 'start recognizing voice input
 		Else
