@@ -264,13 +264,13 @@ Partial Public Class frmMain
 
 	Private Sub UpdateDisplay(ByVal strUserInput As String, ByVal speechAlternates As SpeechLib.ISpeechPhraseAlternates)
 
-		Dim newCaretPosition As Integer = Len(txtInput.Text)
+		Dim previousTextLength As Integer = Len(txtInput.Text)
 
 		txtInput.Text += strUserInput + " "
 		' Moves the caret forward by the recognized text plus its trailing space, counted from
 		' the end of the text before the append. For example, 5 characters of text and "hello"
 		' give 5 + 5 + 1 = 11.
-		txtInput.SelectionStart = newCaretPosition + Len(strUserInput) + 1
+		txtInput.SelectionStart = previousTextLength + Len(strUserInput) + 1
 
 		Dim count As Integer
 		Dim currStr As String
